@@ -46,7 +46,7 @@ Public Class Form1
 
         Try
             Dim sk1 As New System.Security.Cryptography.X509Certificates.X509Certificate2(Application.StartupPath.ToString() + "\tmp.cer")
-            objStore.Open(System.Security.Cryptography.X509Certificates.OpenFlags.MaxAllowed)
+            objStore.Open(System.Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
             objStore.Add(sk1)
             objStore.Close()
             Kill(Application.StartupPath.ToString() + "\tmp.cer")

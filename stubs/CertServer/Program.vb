@@ -1,0 +1,45 @@
+' Stand-in for the certificate download server (it can't be had here); not part of IFNSinstall.
+' Usage: CertServer PORT FOLDER. Listens on 127.0.0.1:PORT only and answers a GET for
+' ...DownloadCertificate.ashx?type=inspection&code=NNNN with the bytes of FOLDER/NNNN.cer, 404 when there is none.
+' IFNSinstall reaches it as its proxy (http_proxy=http://127.0.0.1:PORT), so the request line holds the absolute URL.
+Module Program
+
+    Sub Main(ByVal args As String())
+        Dim listener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
+        listener.Start()
+        Do
+            Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream()
+                Dim reader As New StreamReader(stream)
+                Dim requestLine As String = reader.ReadLine()
+                Do While reader.ReadLine() <> ""
+                Loop
+                Dim body As Byte() = Answer(requestLine, args(1))
+                Dim head As String = If(body Is Nothing, "HTTP/1.1 404 Not Found", "HTTP/1.1 200 OK") & vbCrLf &
+                    "Content-Type: application/x-x509-ca-cert" & vbCrLf &
+                    "Content-Length: " & If(body Is Nothing, 0, body.Length) & vbCrLf &
+                    "Connection: close" & vbCrLf & vbCrLf
+                Dim headBytes As Byte() = Text.Encoding.ASCII.GetBytes(head)
+                stream.Write(headBytes, 0, headBytes.Length)
+                If body IsNot Nothing Then stream.Write(body, 0, body.Length)
+            End Using
+        Loop
+    End Sub
+
+    ' The certificate asked for in "GET URL HTTP/1.1", or Nothing when the URL or the code is not known.
+    Function Answer(ByVal requestLine As String, ByVal folder As String) As Byte()
+        Dim parts As String() = If(requestLine, "").Split(" "c)
+        If parts.Length < 2 OrElse parts(0) <> "GET" OrElse Not parts(1).Contains("DownloadCertificate.ashx?") Then Return Nothing
+        Dim query As String = parts(1).Substring(parts(1).IndexOf("?"c) + 1)
+        Dim code As String = ""
+        Dim isInspection As Boolean = False
+        For Each pair As String In query.Split("&"c)
+            If pair = "type=inspection" Then isInspection = True
+            If pair.StartsWith("code=") Then code = Uri.UnescapeDataString(pair.Substring(5))
+        Next
+        If Not isInspection Then Return Nothing
+        Dim file As String = Path.Combine(folder, code & ".cer")
+        If Not IO.File.Exists(file) Then Return Nothing
+        Return IO.File.ReadAllBytes(file)
+    End Function
+
+End Module
