@@ -7,50 +7,43 @@ Public Class CertificateTests
         Me.stage = stage
     End Sub
 
-    ' Types code into TextBox1 of a shown Form1 and presses Enter there; returns what the message boxes said.
-    Private Shared Function Enter(ByVal code As String, Optional ByRef left As String = Nothing) As List(Of String)
-        Dim remaining As String = Nothing
+    ' Types code into TextBox1 of a shown Form1 and raises Enter on its KeyDown; returns what the message boxes
+    ' said, then what TextBox1 holds.
+    Private Shared Function Enter(ByVal code As String) As List(Of String)
+        Dim left As String = Nothing
         Dim said As List(Of String) = Stage.Run(
             Sub()
                 Dim form As New Form1
                 form.Show()
                 form.TextBox1.Text = code
                 GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form.TextBox1, {New KeyEventArgs(Keys.Enter)})
-                remaining = form.TextBox1.Text
+                left = form.TextBox1.Text
             End Sub)
-        left = remaining
+        said.Add(left)
         Return said
     End Function
 
-    Private Shared Function AddressBook() As X509Certificate2Collection
+    ' The AddressBook store's certificates, before change is made to it.
+    Private Shared Function AddressBook(Optional ByVal change As Action(Of X509Store) = Nothing) As X509Certificate2Collection
         Dim store As New X509Store("AddressBook")
         store.Open(OpenFlags.ReadWrite)
         Dim all As New X509Certificate2Collection(store.Certificates)
+        If change IsNot Nothing Then change(store)
         store.Close()
         Return all
     End Function
 
-    Private Shared Sub Remove(ByVal cert As X509Certificate2)
-        Dim store As New X509Store("AddressBook")
-        store.Open(OpenFlags.ReadWrite)
-        store.Remove(cert)
-        store.Close()
-    End Sub
-
     <Fact>
     Public Sub KnownCodeInstallsItsCertificateAndDeletesOldCookies()
         Dim cert As New X509Certificate2(Path.Combine(stage.Stubs, "certs/7701.cer"))
-        Remove(cert)
+        AddressBook(Sub(store) store.Remove(cert))
         Dim cookie As String = Path.Combine(stage.Profile, "Cookies/user@83.229.189.139[1].txt")
         File.WriteAllText(cookie, "")
 
-        Dim said As List(Of String) = Enter("7701")
-
-        Assert.Equal({"Удалить все сертификаты из хранилища 'Другие пользователи'? (включая старые сертификаты ИФНС)", "Установка завершена"}, said)
-        Assert.Contains(cert, AddressBook().Cast(Of X509Certificate2))
+        Assert.Equal({"Удалить все сертификаты из хранилища 'Другие пользователи'? (включая старые сертификаты ИФНС)", "Установка завершена", "7701"}, Enter("7701"))
+        Assert.Contains(cert, AddressBook(Sub(store) store.Remove(cert)).Cast(Of X509Certificate2))
         Assert.False(File.Exists(cookie))
         Assert.False(File.Exists(Path.Combine(Application.StartupPath, "tmp.cer")))
-        Remove(cert)
     End Sub
 
     <Fact>
@@ -66,12 +59,7 @@ Public Class CertificateTests
 
     <Fact>
     Public Sub NonNumericCodeIsRefusedAndCleared()
-        Dim left As String = Nothing
-
-        Dim said As List(Of String) = Enter("77a1", left)
-
-        Assert.Equal({"Вы должны ввести 4-хзначный код ИФНС"}, said)
-        Assert.Equal("", left)
+        Assert.Equal({"Вы должны ввести 4-хзначный код ИФНС", ""}, Enter("77a1"))
     End Sub
 
 End Class

@@ -6,14 +6,15 @@ Public Class ComponentsTests
 
     Public Sub New(ByVal stage As Stage)
         Me.stage = stage
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Ranges, False)
     End Sub
 
-    ' Presses Button3 on a shown Form1 with WINDIR set to windir; returns what the message boxes said.
-    Private Function Install(ByVal windir As String, ByRef form2Shown As Boolean) As List(Of String)
+    ' Presses Button3 on a shown Form1 with WINDIR at windir in the stand-in tree; returns what the message boxes
+    ' said, then whether Form2 was shown.
+    Private Function Install(ByVal windir As String) As List(Of String)
         Dim shown As Boolean
         Dim stageWindir As String = Environment.GetEnvironmentVariable("WINDIR")
         Environment.SetEnvironmentVariable("WINDIR", Path.Combine(stage.Root, windir))
-        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(Ranges, False)
         Dim said As List(Of String) = Stage.Run(
             Sub()
                 Dim form As New Form1
@@ -22,18 +23,15 @@ Public Class ComponentsTests
                 shown = Application.OpenForms.OfType(Of Form2).Any(Function(f) f.Visible)
             End Sub)
         Environment.SetEnvironmentVariable("WINDIR", stageWindir)
-        form2Shown = shown
+        said.Add(If(shown, "Form2", ""))
         Return said
     End Function
 
     <Fact>
     Public Sub Button3InstallsComponentsAndShowsForm2()
-        Dim shown As Boolean
         Dim system32 As String = Path.Combine(stage.Root, "c:/Windows/system32")
 
-        Dim said As List(Of String) = Install("c:/Windows", shown)
-
-        Assert.Empty(said)
+        Assert.Equal({"Form2"}, Install("c:/Windows"))
         Assert.Equal(Global.IFNSinstall.My.Resources.capicom, File.ReadAllBytes(Path.Combine(system32, "capicom.dll")))
         Assert.Equal(Global.IFNSinstall.My.Resources.CryptoTun, File.ReadAllBytes(Path.Combine(system32, "cryptotun.dll")))
         Assert.False(File.Exists(Path.Combine(stage.Root, "c:/createop.js")))
@@ -42,19 +40,13 @@ Public Class ComponentsTests
             Assert.Equal(2, range.GetValue("https"))
             Assert.NotEmpty(range.GetValue(":Range"))
         Next
-        Assert.True(shown)
     End Sub
 
     <Fact>
     Public Sub WithoutWritableSystem32NothingIsInstalled()
-        Dim shown As Boolean
-
-        Dim said As List(Of String) = Install("c:/NoWindows", shown)
-
-        Assert.Equal({"Для установки некоторых компонентов необходимы права администратора. Установка не будет произведена."}, said)
+        Assert.Equal({"Для установки некоторых компонентов необходимы права администратора. Установка не будет произведена.", ""}, Install("c:/NoWindows"))
         Assert.False(Directory.Exists(Path.Combine(stage.Root, "c:/NoWindows")))
         Assert.Null(Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Ranges))
-        Assert.False(shown)
     End Sub
 
 End Class

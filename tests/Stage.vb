@@ -1,13 +1,8 @@
-' What the README's start command lays out, for the tests: a stand-in Windows tree whose "c:" folder lies in the
-' working folder, the profile folders, stubs/ first on PATH and the certificate server stand-in as the proxy.
-' All tests share it, one after another.
+' What stubs/start lays out, for the tests: a stand-in Windows tree whose "c:" folder lies in the working folder,
+' the profile's folders, stubs/ first on PATH and the certificate server stand-in as the proxy.
 <CollectionDefinition("Program")>
-Public Class ProgramCollection
-    Implements ICollectionFixture(Of Stage)
-End Class
-
 Public Class Stage
-    Implements IDisposable
+    Implements ICollectionFixture(Of Stage), IDisposable
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "ifns-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Stubs As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs"))
@@ -18,8 +13,8 @@ Public Class Stage
         Directory.CreateDirectory(Path.Combine(Profile, "Cookies"))
         Directory.CreateDirectory(Path.Combine(Root, "c:/Windows/system32"))
         File.Copy(Path.Combine(Stubs, "regsvr32.exe"), Path.Combine(Root, "c:/Windows/system32/regsvr32.exe"))
-        Environment.SetEnvironmentVariable("WINDIR", Path.Combine(Root, "c:/Windows"))
         Environment.CurrentDirectory = Root
+        Environment.SetEnvironmentVariable("WINDIR", Path.Combine(Root, "c:/Windows"))
         Environment.SetEnvironmentVariable("PATH", Stubs & ":" & Environment.GetEnvironmentVariable("PATH"))
         Environment.SetEnvironmentVariable("HOMEPATH", Profile)
         Environment.SetEnvironmentVariable("USERPROFILE", Profile)
@@ -29,10 +24,10 @@ Public Class Stage
         free.Stop()
         server = Process.Start("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CertServer.exe"), port, Path.Combine(Stubs, "certs")))
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & port)
-        For tries As Integer = 1 To 100
+        For tries As Integer = 1 To 50
             Try
-                Using client As New Net.Sockets.TcpClient("127.0.0.1", port)
-                End Using
+                Dim client As New Net.Sockets.TcpClient("127.0.0.1", port)
+                client.Close()
                 Exit For
             Catch ex As Net.Sockets.SocketException
                 Threading.Thread.Sleep(100)
@@ -45,8 +40,8 @@ Public Class Stage
         Directory.Delete(Root, True)
     End Sub
 
-    ' Runs body on a UI thread of its own, as the program's forms run, answering each message box
-    ' (Yes to its question, OK to the rest); returns what the boxes said, in order.
+    ' Runs body on a UI thread of its own, answering each message box (Yes to its question, OK to the rest),
+    ' then closes the forms it left open; returns what the boxes said, in order.
     Public Shared Function Run(ByVal body As Action) As List(Of String)
         Dim said As New List(Of String)
         Dim failure As Exception = Nothing
