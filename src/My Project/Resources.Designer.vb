@@ -8,8 +8,6 @@ Namespace My.Resources
 
         Private resourceMan As Global.System.Resources.ResourceManager
 
-        Private resourceCulture As Global.System.Globalization.CultureInfo
-
         Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
@@ -19,30 +17,21 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend Property Culture() As Global.System.Globalization.CultureInfo
-            Get
-                Return resourceCulture
-            End Get
-            Set(ByVal value As Global.System.Globalization.CultureInfo)
-                resourceCulture = value
-            End Set
-        End Property
-
         Friend ReadOnly Property capicom() As Byte()
             Get
-                Return CType(ResourceManager.GetObject("capicom", resourceCulture), Byte())
+                Return CType(ResourceManager.GetObject("capicom"), Byte())
             End Get
         End Property
 
         Friend ReadOnly Property CREATEOP() As String
             Get
-                Return ResourceManager.GetString("CREATEOP", resourceCulture)
+                Return ResourceManager.GetString("CREATEOP")
             End Get
         End Property
 
         Friend ReadOnly Property CryptoTun() As Byte()
             Get
-                Return CType(ResourceManager.GetObject("CryptoTun", resourceCulture), Byte())
+                Return CType(ResourceManager.GetObject("CryptoTun"), Byte())
             End Get
         End Property
 
