@@ -33,7 +33,7 @@ Public Class Form1
 
         Try
 
-            wc.DownloadFile("http://cmn-bgp.kontur-extern.ru/inspector/DownloadCertificate.ashx?type=inspection&code=" + TextBox1.Text.ToString(), Application.StartupPath.ToString() + "\tmp.cer")
+            wc.DownloadFile("https://cmn-bgp.kontur-extern.ru/inspector/DownloadCertificate.ashx?type=inspection&code=" + TextBox1.Text.ToString(), Application.StartupPath.ToString() + "\tmp.cer")
 
         Catch ex As Exception
 

@@ -1,5 +1,6 @@
 ' What stubs/start lays out, for the tests: a stand-in Windows tree whose "c:" folder lies in the working folder,
-' the profile's folders, stubs/ first on PATH and the certificate server stand-in as the proxy.
+' the profile's folders, stubs/ first on PATH, Mono's certificate stores in the tree with the stand-in server's
+' certificate trusted, and the certificate server stand-in as the proxy.
 <CollectionDefinition("Program")>
 Public Class Stage
     Implements ICollectionFixture(Of Stage), IDisposable
@@ -18,6 +19,10 @@ Public Class Stage
         Environment.SetEnvironmentVariable("PATH", Stubs & ":" & Environment.GetEnvironmentVariable("PATH"))
         Environment.SetEnvironmentVariable("HOMEPATH", Profile)
         Environment.SetEnvironmentVariable("USERPROFILE", Profile)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
+        Dim trusted As String = Path.Combine(Root, "server.pem")
+        File.WriteAllText(trusted, "-----BEGIN CERTIFICATE-----" & vbLf & Convert.ToBase64String(New X509Certificate2(Path.Combine(Stubs, "certs/server.pfx")).RawData, Base64FormattingOptions.InsertLineBreaks) & vbLf & "-----END CERTIFICATE-----" & vbLf)
+        Process.Start("cert-sync", "--quiet --user """ & trusted & """").WaitForExit()
         Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         free.Start()
         Dim port As Integer = CType(free.LocalEndpoint, Net.IPEndPoint).Port

@@ -1,28 +1,48 @@
 ' Stand-in for the certificate download server (it can't be had here); not part of IFNSinstall.
-' Usage: CertServer PORT FOLDER. Listens on 127.0.0.1:PORT only and answers a GET for
-' ...DownloadCertificate.ashx?type=inspection&code=NNNN with the bytes of FOLDER/NNNN.cer, 404 when there is none.
-' IFNSinstall reaches it as its proxy (http_proxy=http://127.0.0.1:PORT), so the request line holds the absolute URL.
+' Usage: CertServer PORT FOLDER. Listens on 127.0.0.1:PORT only. IFNSinstall reaches it as its proxy
+' (http_proxy=http://127.0.0.1:PORT) and asks it to CONNECT to the https server; it answers in that tunnel over TLS
+' with FOLDER/server.pfx, and a GET for ...DownloadCertificate.ashx?type=inspection&code=NNNN with the bytes of
+' FOLDER/NNNN.cer, 404 when there is none. A request outside a tunnel (plain http) gets 404.
 Module Program
 
     Sub Main(ByVal args As String())
+        Dim serverCertificate As New X509Certificate2(Path.Combine(args(1), "server.pfx"))
         Dim listener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
         listener.Start()
         Do
-            Using client As TcpClient = listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream()
-                Dim reader As New StreamReader(stream)
-                Dim requestLine As String = reader.ReadLine()
-                Do While reader.ReadLine() <> ""
-                Loop
-                Dim body As Byte() = Answer(requestLine, args(1))
-                Dim head As String = If(body Is Nothing, "HTTP/1.1 404 Not Found", "HTTP/1.1 200 OK") & vbCrLf &
-                    "Content-Type: application/x-x509-ca-cert" & vbCrLf &
-                    "Content-Length: " & If(body Is Nothing, 0, body.Length) & vbCrLf &
-                    "Connection: close" & vbCrLf & vbCrLf
-                Dim headBytes As Byte() = Text.Encoding.ASCII.GetBytes(head)
-                stream.Write(headBytes, 0, headBytes.Length)
-                If body IsNot Nothing Then stream.Write(body, 0, body.Length)
+            Using client As TcpClient = listener.AcceptTcpClient()
+                Try
+                    Dim stream As Stream = client.GetStream()
+                    Dim body As Byte() = Nothing
+                    If ReadRequest(stream).StartsWith("CONNECT ") Then
+                        Send(stream, Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf))
+                        Dim tls As New Security.SslStream(stream)
+                        tls.AuthenticateAsServer(serverCertificate)
+                        stream = tls
+                        body = Answer(ReadRequest(stream), args(1))
+                    End If
+                    Send(stream, Text.Encoding.ASCII.GetBytes(If(body Is Nothing, "HTTP/1.1 404 Not Found", "HTTP/1.1 200 OK") & vbCrLf &
+                        "Content-Type: application/x-x509-ca-cert" & vbCrLf &
+                        "Content-Length: " & If(body Is Nothing, 0, body.Length) & vbCrLf &
+                        "Connection: close" & vbCrLf & vbCrLf))
+                    If body IsNot Nothing Then Send(stream, body)
+                Catch ex As Exception
+                End Try
             End Using
         Loop
+    End Sub
+
+    ' The request line of the request that comes next on stream; its header lines are read past.
+    Function ReadRequest(ByVal stream As Stream) As String
+        Dim reader As New StreamReader(stream)
+        Dim requestLine As String = reader.ReadLine()
+        Do While reader.ReadLine() <> ""
+        Loop
+        Return If(requestLine, "")
+    End Function
+
+    Sub Send(ByVal stream As Stream, ByVal bytes As Byte())
+        stream.Write(bytes, 0, bytes.Length)
     End Sub
 
     ' The certificate asked for in "GET URL HTTP/1.1", or Nothing when the URL or the code is not known.
