@@ -53,6 +53,7 @@ Public Class Form1
         Catch ex As Exception
             MessageBox.Show("Сертификат не установлен!", "Установка сертификатов ИФНС", MessageBoxButtons.OK)
             Close()
+            Exit Sub
         End Try
 
         Shell("cmd /c " + """" + "del %HOMEPATH%\Cookies\*@83.229.189.139[1].txt" + """", AppWinStyle.MinimizedFocus)    ' Удаляем и установливаем cookie

@@ -53,7 +53,7 @@ Public Class CertificateTests
         Dim said As List(Of String) = Enter("9999")
 
         Assert.StartsWith("Не удалось скачать файл сертификата", said(1))
-        Assert.Equal("Сертификат не установлен!", said(2))
+        Assert.Equal({"Сертификат не установлен!", "9999"}, said.Skip(2))
         Assert.Equal(before, AddressBook().Count)
     End Sub
 
