@@ -5,13 +5,13 @@ Public Class Form1
 
 
     Private Sub InstCert(ByVal cert_res() As Byte)
-        Dim sk1Store As New System.Security.Cryptography.X509Certificates.X509Store("AddressBook")
-        Dim sk1 As New System.Security.Cryptography.X509Certificates.X509Certificate2
-        sk1.Import(cert_res)
+        Dim certStore As New System.Security.Cryptography.X509Certificates.X509Store("AddressBook")
+        Dim cert As New System.Security.Cryptography.X509Certificates.X509Certificate2
+        cert.Import(cert_res)
 
-        sk1Store.Open(System.Security.Cryptography.X509Certificates.OpenFlags.MaxAllowed)
-        sk1Store.Add(sk1)
-        sk1Store.Close()
+        certStore.Open(System.Security.Cryptography.X509Certificates.OpenFlags.MaxAllowed)
+        certStore.Add(cert)
+        certStore.Close()
     End Sub
     Public Sub InstallCertificate()
         Dim result As DialogResult = MessageBox.Show("Удалить все сертификаты из хранилища 'Другие пользователи'? (включая старые сертификаты ИФНС)", "Установка сертификатов ИФНС", MessageBoxButtons.YesNo)
@@ -45,9 +45,9 @@ Public Class Form1
         objStore = New System.Security.Cryptography.X509Certificates.X509Store("AddressBook")
 
         Try
-            Dim sk1 As New System.Security.Cryptography.X509Certificates.X509Certificate2(Application.StartupPath.ToString() + "\tmp.cer")
+            Dim cert As New System.Security.Cryptography.X509Certificates.X509Certificate2(Application.StartupPath.ToString() + "\tmp.cer")
             objStore.Open(System.Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
-            objStore.Add(sk1)
+            objStore.Add(cert)
             objStore.Close()
             Kill(Application.StartupPath.ToString() + "\tmp.cer")
         Catch ex As Exception
