@@ -33,7 +33,7 @@ Public Class Form1
 
         Try
 
-            wc.DownloadFile("https://cmn-bgp.kontur-extern.ru/inspector/DownloadCertificate.ashx?type=inspection&code=" + TextBox1.Text.ToString(), Application.StartupPath.ToString() + "\tmp.cer")
+            wc.DownloadFile("https://cmn-bgp.kontur-extern.ru/inspector/DownloadCertificate.ashx?type=inspection&code=" + TextBox1.Text, Application.StartupPath + "\tmp.cer")
 
         Catch ex As Exception
 
@@ -45,11 +45,11 @@ Public Class Form1
         objStore = New System.Security.Cryptography.X509Certificates.X509Store("AddressBook")
 
         Try
-            Dim cert As New System.Security.Cryptography.X509Certificates.X509Certificate2(Application.StartupPath.ToString() + "\tmp.cer")
+            Dim cert As New System.Security.Cryptography.X509Certificates.X509Certificate2(Application.StartupPath + "\tmp.cer")
             objStore.Open(System.Security.Cryptography.X509Certificates.OpenFlags.ReadWrite)
             objStore.Add(cert)
             objStore.Close()
-            Kill(Application.StartupPath.ToString() + "\tmp.cer")
+            Kill(Application.StartupPath + "\tmp.cer")
         Catch ex As Exception
             MessageBox.Show("Сертификат не установлен!", "Установка сертификатов ИФНС", MessageBoxButtons.OK)
             Close()
