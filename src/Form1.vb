@@ -28,8 +28,8 @@ Public Class Form1
 
         Dim wc As New WebClient()
 
-        wc.Proxy = WebRequest.DefaultWebProxy              ' Запросторег сети будет автоматически арределять настрокий прокси сервера из IE
-        wc.Proxy.Credentials = CredentialCache.DefaultNetworkCredentials   ' Передача имени прользователяи парля для аутентификкации текуущему пользователю 
+        wc.Proxy = WebRequest.DefaultWebProxy              ' Запрос сети будет автоматически определять настройки прокси сервера из IE
+        wc.Proxy.Credentials = CredentialCache.DefaultNetworkCredentials   ' Передача имени пользователя и пароля для аутентификации текущего пользователя
 
         Try
 
