@@ -47,7 +47,7 @@ Module Program
 
     ' The certificate asked for in "GET URL HTTP/1.1", or Nothing when the URL or the code is not known.
     Function Answer(ByVal requestLine As String, ByVal folder As String) As Byte()
-        Dim parts As String() = If(requestLine, "").Split(" "c)
+        Dim parts As String() = requestLine.Split(" "c)
         If parts.Length < 2 OrElse parts(0) <> "GET" OrElse Not parts(1).Contains("DownloadCertificate.ashx?") Then Return Nothing
         Dim query As String = parts(1).Substring(parts(1).IndexOf("?"c) + 1)
         Dim code As String = ""
